@@ -99,9 +99,9 @@ Public Class Form1
         FList = Directory.GetDirectories("\Storage Card\Program Files\TalkingClock\Sounds", "*")
         ComboBox2.Items.Clear()
         For Each Dir In FList
-            ' A full path splits as "", "Storage Card", "Program Files", "TalkingClock", "Sounds",
-            ' folder name, so index 5 is the voice folder name that is stored as "dir".
-            ComboBox2.Items.Add(Dir.Split("\")(5))
+            ' The last part of each full path is the voice folder name that is stored as "dir",
+            ' whichever separator the system puts before it.
+            ComboBox2.Items.Add(Path.GetFileName(Dir))
         Next
         ComboBox2.Refresh()
         ComboBox2.SelectedItem = rk.GetValue("dir")
