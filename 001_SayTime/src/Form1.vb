@@ -225,20 +225,18 @@ End Enum
                         Dim timeinsecs As DateTime = Date.Now
                         Dim secondsneeded As Integer
                         If timeinsecs.Second = 0 Then
-                            secondsneeded = 0
+                            ' A whole minute: one minute is left out of ChimeSeconds below.
+                            secondsneeded = 60
                         Else
                             secondsneeded = 60 - timeinsecs.Second
                         End If
                         If chime.GetValue("Interval") = "60" Then
                             ChimeSeconds = 60 - timeinsecs.Minute
                         Else
-                            If timeinsecs.Minute = 0 Then
-                                ChimeSeconds = chime.GetValue("Interval") - 1
-                            ElseIf timeinsecs.Minute > chime.GetValue("Interval") Then
-                                ' ChimeSeconds counts minutes here. At minute 17 with Interval 15,
-                                ' the whole part of 17/15 is 1, so this gives 2.
-                                ChimeSeconds = timeinsecs.Minute - chime.GetValue("Interval") * (timeinsecs.Minute / chime.GetValue("interval")).ToString.Split("."c)(0)
-                            End If
+                            ' ChimeSeconds counts minutes here: the remainder of the minute on the
+                            ' Interval grid. At minute 17 with Interval 15, the whole part of 17/15
+                            ' is 1, so this gives 2; at minutes 0 to 14 the whole part is 0.
+                            ChimeSeconds = timeinsecs.Minute - chime.GetValue("Interval") * (timeinsecs.Minute / chime.GetValue("Interval")).ToString.Split("."c)(0)
                             If ChimeSeconds = "0" Then
                                 ChimeSeconds = chime.GetValue("Interval")
                             Else

@@ -190,7 +190,8 @@ Public Class Form1
                     Dim ST2 As DateTime = Date.Now
                     Dim i2 As Integer
                     If ST2.Second = 0 Then
-                        i2 = 0
+                        ' A whole minute: one minute is left out of t below.
+                        i2 = 60
                     Else
                         i2 = 60 - ST2.Second
                     End If
@@ -200,13 +201,10 @@ Public Class Form1
                     If rk.GetValue("Interval") = "60" Then
                         t = 60 - ST2.Minute
                     Else
-                        If ST2.Minute = 0 Then
-                            t = rk.GetValue("Interval") - 1
-                        ElseIf ST2.Minute > rk.GetValue("Interval") Then
-                            ' The integer part of Minute / Interval is taken by cutting its text
-                            ' at the dot, so 37 / 15 = 2.466... gives 2.
-                            t = ST2.Minute - (rk.GetValue("Interval") * ((ST2.Minute / rk.GetValue("interval")).ToString.Split(".")(0)))
-                        End If
+                        ' t is the remainder of the minute on the Interval grid. The integer part
+                        ' of Minute / Interval is taken by cutting its text at the dot, so
+                        ' 37 / 15 = 2.466... gives 2, and minutes 0 to 14 give 0.
+                        t = ST2.Minute - (rk.GetValue("Interval") * ((ST2.Minute / rk.GetValue("Interval")).ToString.Split(".")(0)))
                         If t = "0" Then
                             t = rk.GetValue("Interval")
                         Else
