@@ -196,9 +196,9 @@ End Enum
                         ' giving tomorrow at Start. At 22:10 with Start 08:00, this gives 08:00
                         ' the next day.
                         span = Date.Now.Date.AddDays(1) - System.DateTime.Now
-                        Dim NextChime As SystemTime = New SystemTime(Now.AddMinutes(span.TotalMinutes).AddHours(TimeValue(chime.GetValue("Start")).Hour).AddMinutes(TimeValue(chime.GetValue("Start")).Minute))
+                        Dim NextChime As SystemTime = New SystemTime(Now.Add(span).AddHours(TimeValue(chime.GetValue("Start")).Hour).AddMinutes(TimeValue(chime.GetValue("Start")).Minute))
                         WakeTime = NextChime
-                        chime.SetValue("Chime", Now.AddMinutes(span.TotalMinutes).AddHours(TimeValue(chime.GetValue("Start")).Hour).AddMinutes(TimeValue(chime.GetValue("Start")).Minute))
+                        chime.SetValue("Chime", Now.Add(span).AddHours(TimeValue(chime.GetValue("Start")).Hour).AddMinutes(TimeValue(chime.GetValue("Start")).Minute))
                         Dim runAppResult As Boolean = CeRunAppAtTime("\Program Files\TalkingClock\SayTime.exe", WakeTime)
                     End If
                 Else

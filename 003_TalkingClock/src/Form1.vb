@@ -162,9 +162,9 @@ Public Class Form1
                     ' ET runs to midnight, then the Start hour and minute are added. At 22:15:30
                     ' with Start 07:30, ET is 104.5 minutes and the chime is 07:30:00 the next
                     ' day.
-                    st = New SystemTime(Now.AddMinutes(ET.TotalMinutes).AddHours(TimeValue(CStr(rk.GetValue("Start"))).Hour).AddMinutes(TimeValue(CStr(rk.GetValue("Start"))).Minute))
-                    rk.SetValue("Chime", Now.AddMinutes(ET.TotalMinutes).AddHours(TimeValue(CStr(rk.GetValue("Start"))).Hour).AddMinutes(TimeValue(CStr(rk.GetValue("Start"))).Minute))
-                    Label4.Text = "Next Chime Will be on: " & Now.AddMinutes(ET.TotalMinutes).AddHours(TimeValue(CStr(rk.GetValue("Start"))).Hour).AddMinutes(TimeValue(CStr(rk.GetValue("Start"))).Minute)
+                    st = New SystemTime(Now.Add(ET).AddHours(TimeValue(CStr(rk.GetValue("Start"))).Hour).AddMinutes(TimeValue(CStr(rk.GetValue("Start"))).Minute))
+                    rk.SetValue("Chime", Now.Add(ET).AddHours(TimeValue(CStr(rk.GetValue("Start"))).Hour).AddMinutes(TimeValue(CStr(rk.GetValue("Start"))).Minute))
+                    Label4.Text = "Next Chime Will be on: " & Now.Add(ET).AddHours(TimeValue(CStr(rk.GetValue("Start"))).Hour).AddMinutes(TimeValue(CStr(rk.GetValue("Start"))).Minute)
                     CeRunAppAtTime("\Program Files\TalkingClock\SayTime.exe", st)
                 End If
             Else
