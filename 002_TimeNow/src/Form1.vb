@@ -29,6 +29,9 @@ Partial Public Class Form1
         hour = ""
         Dim period As String
         period = ""
+        ' The time is read once, so the hour and the minute spoken are of the same moment even
+        ' when a clip plays past a minute or an hour.
+        Dim Now As Date = Date.Now
         ' Converts the 24-hour clock to 12-hour: 0 becomes 12 AM, 12 stays 12 PM, and 13 to 23
         ' lose 12, so 15 becomes 3 PM.
         If Now.Hour = 0 Then

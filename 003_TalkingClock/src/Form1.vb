@@ -330,6 +330,9 @@ Public Class Form1
         PlaySoundwav("\Storage Card\Program Files\TalkingClock\Sounds\" & rk.GetValue("dir") & "\" & "thetime.wav", IntPtr.Zero, SND_FILENAME)
         tmhour = ""
         ampm = ""
+        ' The time is read once, so the hour and the minute spoken are of the same moment even
+        ' when a clip plays past a minute or an hour.
+        Dim Now As Date = Date.Now
         ' Hour 0 is spoken as 12 AM, 12 as 12 PM and 13 to 23 as 1 to 11 PM.
         If Now.Hour = 0 Then
             tmhour = 12
