@@ -53,7 +53,7 @@ Friend Module Programs
             Next
             IO.File.WriteAllText(file, key.ToString())
 
-            Dim exe = Path.Combine(Root, program, "src", "bin", Configuration, "net48", program.Substring(4) & ".exe")
+            Dim exe = Path.Combine(Root, program, "bin", Configuration, "net48", program & ".exe")
             Dim info As New ProcessStartInfo("faketime", "-f ""@" & clock & " x0.001"" mono """ & exe & """")
             info.UseShellExecute = False
             info.RedirectStandardOutput = True

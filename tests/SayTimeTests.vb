@@ -1,10 +1,10 @@
-''' <summary>001_SayTime, started as the phone's scheduler starts it at a booked time.</summary>
+''' <summary>SayTime, started as the phone's scheduler starts it at a booked time.</summary>
 Public Class SayTimeTests
 
     <Fact>
     Public Sub StatusOff_SpeaksAndBooksNothing()
         Dim values = Settings("Status", "0", "Chime", "2026-12-15 09:00:00")
-        Dim calls = Run("001_SayTime", "2026-12-15 09:00:01", values)
+        Dim calls = Run("SayTime", "2026-12-15 09:00:01", values)
 
         Assert.DoesNotContain(calls, Function(c) c.StartsWith("CeRunAppAtTime"))
         Assert.Equal("", Spoken(calls))
@@ -14,7 +14,7 @@ Public Class SayTimeTests
     <Fact>
     Public Sub SpeaksTheChime_ThenStoresAndBooksTheNext()
         Dim values = Settings("Status", "1", "intro", "1", "Interval", "15", "Chime", "2026-12-15 09:05:00")
-        Dim calls = Run("001_SayTime", "2026-12-15 09:06:30", values)
+        Dim calls = Run("SayTime", "2026-12-15 09:06:30", values)
 
         Assert.Equal({"PowerPolicyNotify 3 1", "SetPowerRequirement WAV1: 2 1 (nil) 0", _
                       "thetime", "9", "0", "5", "AM", Booking & "2026-12-15 09:15:00", _
@@ -27,7 +27,7 @@ Public Class SayTimeTests
         Dim values = Settings(changes)
         values("Status") = "1"
         values("Chime") = clock
-        Dim calls = Run("001_SayTime", clock, values)
+        Dim calls = Run("SayTime", clock, values)
         Dim booked = calls.Single(Function(c) c.StartsWith("CeRunAppAtTime"))
         Assert.Equal(CDate(booked.Substring(Booking.Length)), CDate(values("Chime")))
         Return booked.Substring(Booking.Length)
@@ -62,7 +62,7 @@ Public Class SayTimeTests
     Public Sub SpokenTime_TwelveHourClock_ZeroBeforeMinutesOneToNine_NoIntro()
         For Each time In New Dictionary(Of String, String) From {{"00:00", "12 AM"}, {"12:07", "12 0 7 PM"}, {"13:30", "1 30 PM"}}
             Dim values = Settings("Status", "1", "intro", "0", "Chime", "2026-12-15 " & time.Key & ":00")
-            Assert.Equal(time.Value, Spoken(Run("001_SayTime", "2026-12-15 11:11:11", values)))
+            Assert.Equal(time.Value, Spoken(Run("SayTime", "2026-12-15 11:11:11", values)))
         Next
     End Sub
 End Class

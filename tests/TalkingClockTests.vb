@@ -1,5 +1,5 @@
 ''' <summary>
-''' 003_TalkingClock's window, in this process: its Form1 is shown so that Form1_Load runs, and its
+''' TalkingClock's window, in this process: its Form1 is shown so that Form1_Load runs, and its
 ''' menu items are clicked. The registry is the one of the tests' own HOME.
 ''' </summary>
 Public Class TalkingClockTests
