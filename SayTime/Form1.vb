@@ -73,7 +73,7 @@ Public Class Form1
                 Return
             End If
 
-            Dim retval As Integer = ReleasePowerRequirement(handle)
+            ReleasePowerRequirement(handle)
             handle = IntPtr.Zero
         End Sub
 
@@ -140,19 +140,19 @@ End Enum
             End If
 
             If chime.GetValue("intro") = "1" Then
-                Dim Intro As Integer = PlaySoundwav(("\Storage Card\Program Files\TalkingClock\Sounds\" & chime.GetValue("dir") & "\" & "thetime.wav"), IntPtr.Zero, SND_FILENAME)
+                PlaySoundwav(("\Storage Card\Program Files\TalkingClock\Sounds\" & chime.GetValue("dir") & "\" & "thetime.wav"), IntPtr.Zero, SND_FILENAME)
             End If
-            Dim Hour As Integer = PlaySoundwav(("\Storage Card\Program Files\TalkingClock\Sounds\" & chime.GetValue("dir") & "\" & strHours & ".wav"), IntPtr.Zero, SND_FILENAME)
+            PlaySoundwav(("\Storage Card\Program Files\TalkingClock\Sounds\" & chime.GetValue("dir") & "\" & strHours & ".wav"), IntPtr.Zero, SND_FILENAME)
 
             ' On the hour the minute clips are skipped, so the clock says "3 PM". Minutes 1 to 9
             ' get a "0" clip first, so 3:05 plays 3, 0, 5, PM.
             If ChimeTime.Minute <> "00" Then
                 If ChimeTime.Minute < 10 Then
-                    Dim OwnMinute As Integer = PlaySoundwav(("\Storage Card\Program Files\TalkingClock\Sounds\" & chime.GetValue("dir") & "\" & "0" & ".wav"), IntPtr.Zero, SND_FILENAME)
+                    PlaySoundwav(("\Storage Card\Program Files\TalkingClock\Sounds\" & chime.GetValue("dir") & "\" & "0" & ".wav"), IntPtr.Zero, SND_FILENAME)
                 End If
-                Dim Minute As Integer = PlaySoundwav(("\Storage Card\Program Files\TalkingClock\Sounds\" & chime.GetValue("dir") & "\" & ChimeTime.Minute & ".wav"), IntPtr.Zero, SND_FILENAME)
+                PlaySoundwav(("\Storage Card\Program Files\TalkingClock\Sounds\" & chime.GetValue("dir") & "\" & ChimeTime.Minute & ".wav"), IntPtr.Zero, SND_FILENAME)
             End If
-            Dim DayPart = PlaySoundwav(("\Storage Card\Program Files\TalkingClock\Sounds\" & chime.GetValue("dir") & "\" & AMPM & ".wav"), IntPtr.Zero, SND_FILENAME)
+            PlaySoundwav(("\Storage Card\Program Files\TalkingClock\Sounds\" & chime.GetValue("dir") & "\" & AMPM & ".wav"), IntPtr.Zero, SND_FILENAME)
             Dim WakeTime As SystemTime
             If chime.GetValue("Schedule") = 1 Then
                 ' When Start is before End, the window lies within one day. Otherwise it wraps
@@ -174,11 +174,10 @@ End Enum
                         Loop
                         ' The next run reads this stored value as the time to speak.
                         chime.SetValue("Chime", Now.AddMinutes(chime.GetValue("Interval") * count - Now.Minute).AddSeconds(0 - Now.Second))
-                        Dim NextChime As SystemTime = New SystemTime(Now.AddMinutes(chime.GetValue("Interval") * count - Now.Minute).AddSeconds(0 - Now.Second))
-                        WakeTime = NextChime
+                        WakeTime = New SystemTime(Now.AddMinutes(chime.GetValue("Interval") * count - Now.Minute).AddSeconds(0 - Now.Second))
                         ' The path must match where SayTime.exe is installed, or nothing starts at
                         ' WakeTime.
-                        Dim runAppResult As Boolean = CeRunAppAtTime("\Program Files\TalkingClock\SayTime.exe", WakeTime)
+                        CeRunAppAtTime("\Program Files\TalkingClock\SayTime.exe", WakeTime)
                     ElseIf TimeValue(Now).ToString <= TimeValue(chime.GetValue("Start")) And TimeValue(Now).ToString < TimeValue(chime.GetValue("End")) Then
 
                         ' Before the window opens, the wake time is today at Start. At 06:40 with
@@ -186,24 +185,20 @@ End Enum
                         Dim span As New TimeSpan(0)
                         Dim DateStart As Date = CDate(chime.GetValue("Start"))
                         span = TimeValue(DateStart) - TimeValue(System.DateTime.Now)
-                        Dim NextChime As SystemTime = New SystemTime(Now.AddMinutes(span.TotalMinutes))
-                        WakeTime = NextChime
+                        WakeTime = New SystemTime(Now.AddMinutes(span.TotalMinutes))
                         chime.SetValue("Chime", Now.AddMinutes(span.TotalMinutes))
-                        Dim runAppResult As Boolean = CeRunAppAtTime("\Program Files\TalkingClock\SayTime.exe", WakeTime)
+                        CeRunAppAtTime("\Program Files\TalkingClock\SayTime.exe", WakeTime)
                     ElseIf TimeValue(Now).ToString > TimeValue(chime.GetValue("Start")) And TimeValue(Now).ToString >= TimeValue(chime.GetValue("End")) Then 'Start = Start and end = next day
                         Dim span As New TimeSpan(0)
                         ' After the window closes, the span runs to midnight and Start is added,
                         ' giving tomorrow at Start. At 22:10 with Start 08:00, this gives 08:00
                         ' the next day.
                         span = Date.Now.Date.AddDays(1) - System.DateTime.Now
-                        Dim NextChime As SystemTime = New SystemTime(Now.Add(span).AddHours(TimeValue(chime.GetValue("Start")).Hour).AddMinutes(TimeValue(chime.GetValue("Start")).Minute))
-                        WakeTime = NextChime
+                        WakeTime = New SystemTime(Now.Add(span).AddHours(TimeValue(chime.GetValue("Start")).Hour).AddMinutes(TimeValue(chime.GetValue("Start")).Minute))
                         chime.SetValue("Chime", Now.Add(span).AddHours(TimeValue(chime.GetValue("Start")).Hour).AddMinutes(TimeValue(chime.GetValue("Start")).Minute))
-                        Dim runAppResult As Boolean = CeRunAppAtTime("\Program Files\TalkingClock\SayTime.exe", WakeTime)
+                        CeRunAppAtTime("\Program Files\TalkingClock\SayTime.exe", WakeTime)
                     End If
                 Else
-                    Dim span1 As New TimeSpan(0)
-                    span1 = Date.Now.Date.AddDays(1) - System.DateTime.Now
                     ' Now is in the evening part of a window that wraps past midnight.
                     If TimeValue(Now).ToString >= TimeValue(chime.GetValue("Start")) And TimeValue(Now).ToString > TimeValue(chime.GetValue("End")) Then
                         count = 1 'count = the current known increment (we started with 1)
@@ -217,9 +212,8 @@ End Enum
                             count = count + 1
                         Loop
                         chime.SetValue("Chime", Now.AddMinutes(chime.GetValue("Interval") * count - Now.Minute).AddSeconds(0 - Now.Second))
-                        Dim NextChime As SystemTime = New SystemTime(Now.AddMinutes(chime.GetValue("Interval") * count - Now.Minute).AddSeconds(0 - Now.Second))
-                        WakeTime = NextChime
-                        Dim runAppResult As Boolean = CeRunAppAtTime("\Program Files\TalkingClock\SayTime.exe", WakeTime)
+                        WakeTime = New SystemTime(Now.AddMinutes(chime.GetValue("Interval") * count - Now.Minute).AddSeconds(0 - Now.Second))
+                        CeRunAppAtTime("\Program Files\TalkingClock\SayTime.exe", WakeTime)
                     ElseIf TimeValue(Now).ToString < TimeValue(chime.GetValue("Start")) And TimeValue(Now).ToString < TimeValue(chime.GetValue("End")) Then
 
                         Dim timeinsecs As DateTime = Date.Now
@@ -247,19 +241,17 @@ End Enum
                         ' 18, so the next chime is 02:17:42 plus 12 minutes and 18 seconds, which
                         ' is 02:30:00.
                         chime.SetValue("Chime", timeinsecs.AddMinutes(ChimeSeconds - 1).AddSeconds(secondsneeded))
-                        Dim NextChime As SystemTime = New SystemTime(timeinsecs.AddMinutes(ChimeSeconds - 1).AddSeconds(secondsneeded))
-                        WakeTime = NextChime
-                        Dim runAppResult As Boolean = CeRunAppAtTime("\Program Files\TalkingClock\SayTime.exe", WakeTime)
+                        WakeTime = New SystemTime(timeinsecs.AddMinutes(ChimeSeconds - 1).AddSeconds(secondsneeded))
+                        CeRunAppAtTime("\Program Files\TalkingClock\SayTime.exe", WakeTime)
 
                     ElseIf TimeValue(Now).ToString < TimeValue(chime.GetValue("Start")) And TimeValue(Now).ToString >= TimeValue(chime.GetValue("End")) Then 'Start = Start and end = next day
                         Dim span As New TimeSpan(0)
                         Dim DateStart As Date = CDate(chime.GetValue("Start"))
                         span = TimeValue(DateStart) - TimeValue(System.DateTime.Now)
-                        Dim NextChime As SystemTime = New SystemTime(Now.AddMinutes(span.TotalMinutes))
-                        WakeTime = NextChime
+                        WakeTime = New SystemTime(Now.AddMinutes(span.TotalMinutes))
                         chime.SetValue("Chime", Now.AddMinutes(span.TotalMinutes))
 
-                        Dim runAppResult As Boolean = CeRunAppAtTime("\Program Files\TalkingClock\SayTime.exe", WakeTime)
+                        CeRunAppAtTime("\Program Files\TalkingClock\SayTime.exe", WakeTime)
 
                     End If
                 End If
@@ -276,9 +268,8 @@ End Enum
                     count = count + 1
                 Loop
                 chime.SetValue("Chime", Now.AddMinutes(chime.GetValue("Interval") * count - Now.Minute).AddSeconds(0 - Now.Second))
-                Dim NextChime As SystemTime = New SystemTime(Now.AddMinutes(chime.GetValue("Interval") * count - Now.Minute).AddSeconds(0 - Now.Second))
-                WakeTime = NextChime
-                Dim runAppResult As Boolean = CeRunAppAtTime("\Program Files\TalkingClock\SayTime.exe", WakeTime)
+                WakeTime = New SystemTime(Now.AddMinutes(chime.GetValue("Interval") * count - Now.Minute).AddSeconds(0 - Now.Second))
+                CeRunAppAtTime("\Program Files\TalkingClock\SayTime.exe", WakeTime)
             End If
         End If
         ' The form never shows. The key is closed, the audio requirement is released, unattended

@@ -124,7 +124,6 @@ Public Class Form1
     Private Sub MenuItem3_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles MenuItem3.Click
         Dim rk As RegistryKey
         Dim st As SystemTime
-        Dim ct As SystemTime
         Dim i As Integer
         Dim ET As TimeSpan
         rk = Registry.CurrentUser.OpenSubKey("Software\TalkingClock", True)
@@ -171,8 +170,6 @@ Public Class Form1
                 ' Window crosses midnight: now at or after Start is the evening part, now before
                 ' both is the early-morning part, and now between End and Start is outside and
                 ' waits until Start.
-                ET = New TimeSpan
-                ET = Date.Now.Date.AddDays(1) - Date.Now
                 If (Date.Compare(CDate(TimeValue(Now).ToString), TimeValue(CStr(rk.GetValue("Start")))) >= 0) And (Date.Compare(CDate(TimeValue(Now).ToString), TimeValue(CStr(rk.GetValue("End")))) > 0) Then
                     i = 1
                     While Date.Compare(Now, Now.AddMinutes(rk.GetValue("Interval") * i - Now.Minute).AddSeconds(0 - Now.Second)) > 0
@@ -217,10 +214,10 @@ Public Class Form1
                 ElseIf Date.Compare(CDate(TimeValue(Now).ToString), TimeValue(CStr(rk.GetValue("Start")))) < 0 And Date.Compare(CDate(TimeValue(Now).ToString), TimeValue(CStr(rk.GetValue("End")))) >= 0 Then
                     ET = New TimeSpan
                     ET = TimeValue(CDate(rk.GetValue("Start"))) - TimeValue(Date.Now)
-                    ct = New SystemTime(Now.AddMinutes(ET.TotalMinutes))
+                    st = New SystemTime(Now.AddMinutes(ET.TotalMinutes))
                     rk.SetValue("Chime", Now.AddMinutes(ET.TotalMinutes))
                     Label4.Text = "Next Chime Will be on: " & Now.AddMinutes(ET.TotalMinutes)
-                    CeRunAppAtTime("\Program Files\TalkingClock\SayTime.exe", ct)
+                    CeRunAppAtTime("\Program Files\TalkingClock\SayTime.exe", st)
                 End If
             End If
         Else
@@ -243,13 +240,11 @@ Public Class Form1
     Private Sub MenuItem4_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles MenuItem4.Click
         Dim rk As RegistryKey
         Dim StartTime As SystemTime
-        Dim ZeroTime As New SystemTime
         rk = Registry.CurrentUser.OpenSubKey("Software\TalkingClock", True)
         rk.SetValue("Status", "0")
         rk.Close()
         StartTime = New SystemTime(Now.AddSeconds(1))
-        ZeroTime = StartTime
-        CeRunAppAtTime("\Program Files\TalkingClock\SayTime.exe", ZeroTime)
+        CeRunAppAtTime("\Program Files\TalkingClock\SayTime.exe", StartTime)
         Label1.Text = "telveVel's Talking Clock = OFF"
     End Sub
 
