@@ -79,7 +79,7 @@ Public Class Form1
 
 
     Public Enum PowerMode As Integer
-        ReevaluateStat = 1
+        ReevaluateState = 1
         PowerChange = 2
         UnattendedMode = 3
         SuspendKeyOrPwrButtonPressed = 4
@@ -122,7 +122,7 @@ End Enum
 
             'Declare scheduling variables:
             Dim count As Integer
-            Dim ChimeSeconds As Integer
+            Dim ChimeMinutes As Integer
             ' Converts 24-hour time to a 12-hour clip name. Hour 0 becomes 12 AM, 12 becomes 12
             ' PM, and 13 becomes 1 PM.
             If ChimeTime.Hour = 0 Then
@@ -216,32 +216,32 @@ End Enum
                         CeRunAppAtTime("\Program Files\TalkingClock\SayTime.exe", WakeTime)
                     ElseIf TimeValue(Now).ToString < TimeValue(chime.GetValue("Start")) And TimeValue(Now).ToString < TimeValue(chime.GetValue("End")) Then
 
-                        Dim timeinsecs As DateTime = Date.Now
+                        Dim timeNow As DateTime = Date.Now
                         Dim secondsneeded As Integer
-                        If timeinsecs.Second = 0 Then
-                            ' A whole minute: one minute is left out of ChimeSeconds below.
+                        If timeNow.Second = 0 Then
+                            ' A whole minute: one minute is left out of ChimeMinutes below.
                             secondsneeded = 60
                         Else
-                            secondsneeded = 60 - timeinsecs.Second
+                            secondsneeded = 60 - timeNow.Second
                         End If
                         If chime.GetValue("Interval") = "60" Then
-                            ChimeSeconds = 60 - timeinsecs.Minute
+                            ChimeMinutes = 60 - timeNow.Minute
                         Else
-                            ' ChimeSeconds counts minutes here: the remainder of the minute on the
-                            ' Interval grid. At minute 17 with Interval 15, the whole part of 17/15
-                            ' is 1, so this gives 2; at minutes 0 to 14 the whole part is 0.
-                            ChimeSeconds = timeinsecs.Minute - chime.GetValue("Interval") * (timeinsecs.Minute / chime.GetValue("Interval")).ToString.Split("."c)(0)
-                            If ChimeSeconds = "0" Then
-                                ChimeSeconds = chime.GetValue("Interval")
+                            ' ChimeMinutes is the remainder of the minute on the Interval grid. At
+                            ' minute 17 with Interval 15, the whole part of 17/15 is 1, so this
+                            ' gives 2; at minutes 0 to 14 the whole part is 0.
+                            ChimeMinutes = timeNow.Minute - chime.GetValue("Interval") * (timeNow.Minute / chime.GetValue("Interval")).ToString.Split("."c)(0)
+                            If ChimeMinutes = "0" Then
+                                ChimeMinutes = chime.GetValue("Interval")
                             Else
-                                ChimeSeconds = chime.GetValue("Interval") - ChimeSeconds
+                                ChimeMinutes = chime.GetValue("Interval") - ChimeMinutes
                             End If
                         End If
-                        ' At 02:17:42 with Interval 15, ChimeSeconds is 13 and secondsneeded is
+                        ' At 02:17:42 with Interval 15, ChimeMinutes is 13 and secondsneeded is
                         ' 18, so the next chime is 02:17:42 plus 12 minutes and 18 seconds, which
                         ' is 02:30:00.
-                        chime.SetValue("Chime", timeinsecs.AddMinutes(ChimeSeconds - 1).AddSeconds(secondsneeded))
-                        WakeTime = New SystemTime(timeinsecs.AddMinutes(ChimeSeconds - 1).AddSeconds(secondsneeded))
+                        chime.SetValue("Chime", timeNow.AddMinutes(ChimeMinutes - 1).AddSeconds(secondsneeded))
+                        WakeTime = New SystemTime(timeNow.AddMinutes(ChimeMinutes - 1).AddSeconds(secondsneeded))
                         CeRunAppAtTime("\Program Files\TalkingClock\SayTime.exe", WakeTime)
 
                     ElseIf TimeValue(Now).ToString < TimeValue(chime.GetValue("Start")) And TimeValue(Now).ToString >= TimeValue(chime.GetValue("End")) Then 'Start = Start and end = next day

@@ -182,35 +182,36 @@ Public Class Form1
                 ElseIf (Date.Compare(CDate(TimeValue(Now).ToString), TimeValue(CStr(rk.GetValue("Start")))) < 0) And (Date.Compare(CDate(TimeValue(Now).ToString), TimeValue(CStr(rk.GetValue("End")))) < 0) Then
                     ' Overnight window, now after midnight and before End. The next slot is the
                     ' seconds to the next whole minute plus the minutes to the next Interval
-                    ' boundary. At 02:37:20 with Interval 15, i2 is 40, t becomes 37 - 30 = 7 and
-                    ' then 15 - 7 = 8, so the chime is 02:37:20 + 7 min 40 s = 02:45:00.
-                    Dim ST2 As DateTime = Date.Now
-                    Dim i2 As Integer
-                    If ST2.Second = 0 Then
-                        ' A whole minute: one minute is left out of t below.
-                        i2 = 60
+                    ' boundary. At 02:37:20 with Interval 15, secondsneeded is 40, ChimeMinutes
+                    ' becomes 37 - 30 = 7 and then 15 - 7 = 8, so the chime is 02:37:20 + 7 min
+                    ' 40 s = 02:45:00.
+                    Dim timeNow As DateTime = Date.Now
+                    Dim secondsneeded As Integer
+                    If timeNow.Second = 0 Then
+                        ' A whole minute: one minute is left out of ChimeMinutes below.
+                        secondsneeded = 60
                     Else
-                        i2 = 60 - ST2.Second
+                        secondsneeded = 60 - timeNow.Second
                     End If
-                    Dim t As Integer
-                    ' For 60 the boundary is the next hour: at 02:37:20 t is 23 and the chime is
-                    ' 02:37:20 + 22 min 40 s = 03:00:00.
+                    Dim ChimeMinutes As Integer
+                    ' For 60 the boundary is the next hour: at 02:37:20 ChimeMinutes is 23 and the
+                    ' chime is 02:37:20 + 22 min 40 s = 03:00:00.
                     If rk.GetValue("Interval") = "60" Then
-                        t = 60 - ST2.Minute
+                        ChimeMinutes = 60 - timeNow.Minute
                     Else
-                        ' t is the remainder of the minute on the Interval grid. The integer part
-                        ' of Minute / Interval is taken by cutting its text at the dot, so
-                        ' 37 / 15 = 2.466... gives 2, and minutes 0 to 14 give 0.
-                        t = ST2.Minute - (rk.GetValue("Interval") * ((ST2.Minute / rk.GetValue("Interval")).ToString.Split(".")(0)))
-                        If t = "0" Then
-                            t = rk.GetValue("Interval")
+                        ' ChimeMinutes is the remainder of the minute on the Interval grid. The
+                        ' integer part of Minute / Interval is taken by cutting its text at the
+                        ' dot, so 37 / 15 = 2.466... gives 2, and minutes 0 to 14 give 0.
+                        ChimeMinutes = timeNow.Minute - (rk.GetValue("Interval") * ((timeNow.Minute / rk.GetValue("Interval")).ToString.Split(".")(0)))
+                        If ChimeMinutes = "0" Then
+                            ChimeMinutes = rk.GetValue("Interval")
                         Else
-                            t = rk.GetValue("Interval") - t
+                            ChimeMinutes = rk.GetValue("Interval") - ChimeMinutes
                         End If
                     End If
-                    rk.SetValue("Chime", ST2.AddMinutes(t - 1).AddSeconds(i2))
-                    Label4.Text = "Next Chime Will be on: " & ST2.AddMinutes(t - 1).AddSeconds(i2)
-                    CeRunAppAtTime("\Program Files\TalkingClock\SayTime.exe", New SystemTime(ST2.AddMinutes(t - 1).AddSeconds(i2)))
+                    rk.SetValue("Chime", timeNow.AddMinutes(ChimeMinutes - 1).AddSeconds(secondsneeded))
+                    Label4.Text = "Next Chime Will be on: " & timeNow.AddMinutes(ChimeMinutes - 1).AddSeconds(secondsneeded)
+                    CeRunAppAtTime("\Program Files\TalkingClock\SayTime.exe", New SystemTime(timeNow.AddMinutes(ChimeMinutes - 1).AddSeconds(secondsneeded)))
                 ElseIf Date.Compare(CDate(TimeValue(Now).ToString), TimeValue(CStr(rk.GetValue("Start")))) < 0 And Date.Compare(CDate(TimeValue(Now).ToString), TimeValue(CStr(rk.GetValue("End")))) >= 0 Then
                     ET = New TimeSpan
                     ET = TimeValue(CDate(rk.GetValue("Start"))) - TimeValue(Date.Now)
