@@ -69,7 +69,7 @@ Public Class Form1
 
         Public Sub Release()
             ' A zero handle means no requirement is held, so there is nothing to release.
-            If handle.ToInt32() = 0 Then
+            If handle = IntPtr.Zero Then
                 Return
             End If
 

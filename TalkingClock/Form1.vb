@@ -11,7 +11,6 @@ Public Class Form1
     Private Const SND_ASYNC As Int32 = &H1              ' play asynchronously
     Public Const SND_SYNC As Int32 = &H0                ' play synchronously (default)
 
-    ' Equals &h20000
     Private Const SND_FILENAME As Int32 = &H20000       ' name is a file name
 
     ''' <summary>
